@@ -1,0 +1,40 @@
+Public Class FormOption
+    Public IntervalShot As Integer '[s]
+    Public IntervalPlot As Integer '[s]
+    Public MaxAutoShot As Integer '[-]
+
+    Public Class FormOptions
+        Public IntervalShot As Integer '[s]
+        Public IntervalPlot As Integer '[s]
+        Public MaxAutoShot As Integer '[-]
+    End Class
+
+    Public ReadOnly Property FormOpt() As FormOptions
+        Get
+            ' Parses anew on each read; CInt throws on empty or non-numeric text and rounds halves
+            ' to even, so "2.5" gives 2.
+            FormOpt = New FormOptions
+            FormOpt.IntervalShot = CInt(TextShotTimer.Text)
+            FormOpt.IntervalPlot = CInt(TextPlotTimer.Text)
+            FormOpt.MaxAutoShot = CInt(TextMaxAutoShot.Text)
+        End Get
+    End Property
+
+
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+        Close()
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Close()
+    End Sub
+
+    ''' <summary>
+    ''' Set the public fields before showing the form, since they fill the boxes only here.
+    ''' </summary>
+    Private Sub FormOption_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        TextShotTimer.Text = CStr(IntervalShot)
+        TextPlotTimer.Text = CStr(IntervalPlot)
+        TextMaxAutoShot.Text = CStr(MaxAutoShot)
+    End Sub
+End Class
