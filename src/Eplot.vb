@@ -103,7 +103,7 @@ Module Eplot
     ''' </summary>
     Public Sub Eplot1(ByVal xarr() As Single, ByVal yarr() As Single, ByVal title As String)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -116,7 +116,7 @@ Module Eplot
     End Sub
     Public Sub Eplot1Error(ByVal xarr() As Single, ByVal yarr() As Single, ByVal dyarr() As Single, ByVal title As String)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -131,7 +131,7 @@ Module Eplot
     End Sub
     Public Sub Eplot2Error(ByVal xarr() As Single, ByVal yarr() As Single, ByVal dyarr() As Single, ByVal yarr2() As Single, ByVal dyarr2() As Single, ByVal title As String)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -153,7 +153,7 @@ Module Eplot
     ''' </summary>
     Public Sub Eplot2(ByVal xarr() As Single, ByVal yarr() As Single, ByVal yarr2() As Single, ByVal title As String)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -172,7 +172,7 @@ Module Eplot
     ''' </summary>
     Public Sub Eplot2X(ByVal xarr() As Single, ByVal yarr() As Single, ByVal xarr2() As Single, ByVal yarr2() As Single, ByVal title As String)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -188,7 +188,7 @@ Module Eplot
     End Sub
     Public Sub Eplot3(ByVal xarr() As Single, ByVal yarr() As Single, ByVal yarr2() As Single, ByVal yarr3() As Single, ByVal title As String)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -207,7 +207,7 @@ Module Eplot
     End Sub
     Public Sub Eplot4(ByVal xarr() As Single, ByVal yarr() As Single, ByVal yarr2() As Single, ByVal yarr3() As Single, ByVal yarr4() As Single, ByVal title As String)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -229,7 +229,7 @@ Module Eplot
     End Sub
     Public Sub Eplot2D1(ByVal xarr() As Single, ByVal yarr() As Single, ByVal zarr(,) As Single, ByVal title As String)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -251,7 +251,7 @@ Module Eplot
     Public Sub Eplot2D2D1(ByVal xarr() As Single, ByVal yarr() As Single, ByVal zarr(,) As Single, ByVal xarr2() As Single, ByVal yarr2() As Single, ByVal zarr2(,) As Single, ByVal title As String)
         'plot 2D zarr, zarr2 including x,y beyond z boundary (zarr2,xarr2,yarr2)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -275,7 +275,7 @@ Module Eplot
     ByVal xarr3() As Single, ByVal yarr3() As Single, ByVal title As String)
         'plot 2D zarr, zarr2 including x,y beyond z boundary (zarr2,xarr2,yarr2)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -304,7 +304,7 @@ Module Eplot
     ByVal xarr2() As Single, ByVal yarr2() As Single, ByVal title As String)
         'plot 2D zarr, with x,y beyond z boundary(xarr2,yarr2)
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr
@@ -325,7 +325,7 @@ Module Eplot
            ByVal xarr3() As Single, ByVal yarr3() As Single, ByVal title As String)
         'plot 2D zarr, with x,y beyond z boundary(xarr2,yarr2), xarr3,yarr3 line
 
-        Dim f = New pview.FormSPlot
+        Dim f = New FormSPlot
         With f
             .Xdata = xarr
             .Ydata = yarr

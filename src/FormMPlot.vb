@@ -806,7 +806,6 @@ y1 As Single, ByVal unitx As Single, ByVal unity As Single, ByRef XGrid() As Sin
         Call SetHist()
 
         graphicsOne = CreateGraphics()
-        SetStyle(ControlStyles.DoubleBuffer, True)
         Me.Location = New Point(locationx, locationy)
         xmarker = x0init
         flagTimeSlice = False
