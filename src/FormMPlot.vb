@@ -867,6 +867,10 @@ y1 As Single, ByVal unitx As Single, ByVal unity As Single, ByRef XGrid() As Sin
         Call Close()
     End Sub
 
+    Private Sub MenuFileClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuFileClose.Click
+        Call Close()
+    End Sub
+
     Private Sub FormMPlot_MouseDown1(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
         ' The zoom mode lives only in this menu caption. The handlers compare the exact texts
         ' "Zoom is On" and "Zoom is Off", so the caption and these comparisons must change
@@ -1229,8 +1233,8 @@ y1 As Single, ByVal unitx As Single, ByVal unity As Single, ByRef XGrid() As Sin
             yarr2_sum = yarr2_sum + yarr(i) ^ 2
         Next i
         ave = yarr_sum / n
-        rms = yarr2_sum / n
-        stdev = rms - ave ^ 2
+        rms = Sqrt(yarr2_sum / n)
+        stdev = Sqrt(Max(yarr2_sum / n - ave ^ 2, 0))
         maxv = yarr(0) : minv = maxv
         For i = 1 To n - 1
             If yarr(i) > maxv Then

@@ -98,8 +98,8 @@ Public Class FormPlotOption
             Textxmarker.Text = xmarkerold
         Else
             Checkxmarker.CheckState = CheckState.Unchecked
+            Textxmarker.Text = x0old
         End If
-        Textxmarker.Text = x0old
         Textxmarker.Refresh()
     End Sub
 
@@ -115,8 +115,9 @@ Public Class FormPlotOption
         denom = denom / kx1
         ' Xdata is assumed evenly spaced with at least two samples. The step is the mean spacing:
         ' with Xdata from 0 to 25 and kx1 = 250, the step is 0.1, and a marker at 5 gives (5 - 0)
-        ' / 0.1 + 1 = 51. Assigning to Integer rounds to nearest, with ties going to even.
-        kx0 = (Xmarker - Xdata(0)) / denom + 1
+        ' / 0.1 = 50, the sample TimeSlice picks. Assigning to Integer rounds to nearest, with ties
+        ' going to even.
+        kx0 = (Xmarker - Xdata(0)) / denom
         value = "Shot,  Time[ms], "
         ' Only plots with FlagPlot set get a header, matching the row loop below so the columns
         ' line up.

@@ -53,6 +53,19 @@ Public Module ProgramFolder
         target.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, New Object() {target, If(e, EventArgs.Empty)})
     End Sub
 
+    ''' <summary>
+    ''' Presses the button of a dialog whose text, less its mnemonic, is text.
+    ''' </summary>
+    Public Sub PressButton(ByVal parent As Control, ByVal text As String)
+        For Each c As Control In parent.Controls
+            If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = text Then
+                DirectCast(c, Button).PerformClick()
+                Exit Sub
+            End If
+            PressButton(c, text)
+        Next
+    End Sub
+
     Public Function OpenPlots() As List(Of FormMPlot)
         Return Application.OpenForms.OfType(Of FormMPlot).ToList()
     End Function
