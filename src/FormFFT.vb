@@ -13,7 +13,7 @@ Public Class FormFFT
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
-
+        startdir = CurDir()
     End Sub
 
     Private Const conPi As Double = 3.14159265358979

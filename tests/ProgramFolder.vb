@@ -15,6 +15,7 @@ Public Module ProgramFolder
     Public Sub Enter()
         If Not Directory.Exists(Data) Then
             Directory.CreateDirectory(Data)
+            Directory.CreateDirectory(Path.Combine(Root, "C:", "Documents and Settings", "plotuser", "デスクトップ"))
             For Each f In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
                 If f.EndsWith(".dat") Or f.EndsWith(".txt") Then File.Copy(f, Path.Combine(Prog, Path.GetFileName(f)))
             Next
