@@ -153,9 +153,10 @@ Public Class pview
         FMOption.IntervalPlot = IntervalPlot
         FMOption.MaxAutoShot = MaxAutoShot
         If FMOption.ShowDialog(Me) = DialogResult.OK Then
-            IntervalShot = FMOption.FormOpt.IntervalShot
-            IntervalPlot = FMOption.FormOpt.IntervalPlot
-            MaxAutoShot = FMOption.FormOpt.MaxAutoShot
+            Dim FormOpt As FormOption.FormOptions = FMOption.FormOpt
+            IntervalShot = FormOpt.IntervalShot
+            IntervalPlot = FormOpt.IntervalPlot
+            MaxAutoShot = FormOpt.MaxAutoShot
         End If
     End Sub
 
