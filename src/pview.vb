@@ -36,6 +36,13 @@ Public Class pview
         Return line.Trim <> "" AndAlso Not line.Trim.StartsWith(";")
     End Function
 
+    ''' <summary>
+    ''' The shot file of the data folder, named as ExtractShotNumber reads it back: N00123.
+    ''' </summary>
+    Private Function ShotFile(ByVal shot As Integer) As String
+        Return TextData.Text & "\N" & Format(shot, "00000")
+    End Function
+
     Private Sub PlotShots()
         Dim PInfo As PlotInfo
         Dim DInfo As DataInfo
@@ -101,7 +108,7 @@ Public Class pview
 
         For is1 = 0 To nshot - 1
             PInfo.ShotArr(0, is1) = CInt(shots(is1))
-            filename = TextData.Text & "\N" & Format(PInfo.ShotArr(0, is1), "00000")
+            filename = ShotFile(PInfo.ShotArr(0, is1))
             For ip = 0 To nsig - 1
                 ADCC = New ADCChannel
                 Call AInfo_to_ADCC(ip, AInfo, ADCC)
@@ -172,7 +179,7 @@ Public Class pview
     Private Sub TimerShot_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimerShot.Tick
         Dim shots() As String = TextShot.Text.Split(","c)
         Dim nextshot As Integer = CInt(shots(UBound(shots))) + 1
-        If Not My.Computer.FileSystem.FileExists(TextData.Text & "\N" & Format(nextshot, "00000")) Then Exit Sub
+        If Not My.Computer.FileSystem.FileExists(ShotFile(nextshot)) Then Exit Sub
         TextShot.Text = CStr(nextshot)
         Call PlotShots()
         NoofAutoShot = NoofAutoShot + 1
