@@ -362,7 +362,7 @@ Iterate:
                 End If
             End If
             If z11 = level And z01 = level Then
-                If (z00 = level) Or (z01 = level) Then
+                If (z00 = level) Or (z10 = level) Then
                     contour0 = False
                     Exit Function
                 Else

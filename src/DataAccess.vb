@@ -90,7 +90,7 @@ Module DataAccess
         If Not ReadHeader(filename, ADCC) Then
             Return False 'header info not found
         Else
-            ReadData(filename, ADCC)
+            If Not ReadData(filename, ADCC) Then Return False
             Return True
         End If
     End Function
@@ -551,7 +551,10 @@ Module DataAccess
         ADCC.gain = AInfo.garr(isignal) : ADCC.offsettiming = AInfo.oarr(isignal) : ADCC.smoothingtime = AInfo.sarr(isignal)
     End Sub
 
-    Public Sub ReadData(ByVal Filename As String, ByRef ADCC As ADCChannel)
+    ''' <summary>
+    ''' False when the file cannot be opened, for example while it is being written.
+    ''' </summary>
+    Public Function ReadData(ByVal Filename As String, ByRef ADCC As ADCChannel) As Boolean
         Dim itemp As Integer
         Dim temp As Byte
         Dim a As Single
@@ -566,7 +569,7 @@ Module DataAccess
             ' Note: Shared is no enough and returns error if the file is being written
         Catch ex As Exception
             FileClose()     ' close all open files
-            Exit Sub
+            Return False
         End Try
         ' The address from ReadHeader counts bytes from 0, while Seek counts from 1.
         Seek(tempfilenumber, ADCC.address + 1) 'address comes from "ReadHeader" 
@@ -618,8 +621,8 @@ Module DataAccess
 
         '	taking care of offset time
         Offset_Correction(ADCC)
-
-    End Sub
+        Return True
+    End Function
 #End Region
 
 #Region "Get_NL104 new ver."
@@ -639,8 +642,8 @@ Module DataAccess
         If ich = 1 Then Call SetNLdata(ADCC_C, ADCC_S, ADCC)
         If ich = 2 Then Call SetNLdata2(ADCC_C, ADCC_S, ADCC)
         If ReadHeader(Filename, ADCC_C) And ReadHeader(Filename, ADCC_S) Then
-            Call ReadData(Filename, ADCC_C)
-            Call ReadData(Filename, ADCC_S)
+            If Not ReadData(Filename, ADCC_C) Then Return False
+            If Not ReadData(Filename, ADCC_S) Then Return False
         Else
             Return False 'header info not found
         End If
@@ -684,7 +687,7 @@ Module DataAccess
         ADCC.samples = ADCC_C.samples
         ADCC.stime = ADCC_C.stime
         ADCC.timestep = ADCC_C.timestep
-        ReDim ADCC.data(0 To ADCC.samples)
+        ReDim ADCC.data(0 To ADCC.samples - 1)
         Call CalNL104(Freq, ADCC_C, ADCC_S, ADCC)
         Return True
     End Function
@@ -814,11 +817,11 @@ Module DataAccess
         ' All five headers must be found before any data is read. Otherwise nothing is read and
         ' False is returned.
         If fileread_ip And fileread_tf And fileread_pf1 And fileread_pf2 And fileread_pf3 Then
-            Call ReadData(Filename, ADCC_Ip)
-            Call ReadData(Filename, ADCC_TF)
-            Call ReadData(Filename, ADCC_PF1)
-            Call ReadData(Filename, ADCC_PF2)
-            Call ReadData(Filename, ADCC_pf3)
+            If Not ReadData(Filename, ADCC_Ip) Then Return False
+            If Not ReadData(Filename, ADCC_TF) Then Return False
+            If Not ReadData(Filename, ADCC_PF1) Then Return False
+            If Not ReadData(Filename, ADCC_PF2) Then Return False
+            If Not ReadData(Filename, ADCC_pf3) Then Return False
         Else
             Return False 'header info not found
         End If
@@ -874,7 +877,7 @@ Module DataAccess
         ADCC_Ip.crate = 1 : ADCC_Ip.station = 1 : ADCC_Ip.channel = 6 : ADCC_Ip.gain = 0.174 : ADCC_Ip.offsettiming = -0.5 : ADCC_Ip.smoothingtime = ADCC.smoothingtime
         ADCC_PF1.crate = 1 : ADCC_PF1.station = 1 : ADCC_PF1.channel = 3 : ADCC_PF1.gain = 0.115 : ADCC_PF1.offsettiming = -0.5 : ADCC_PF1.smoothingtime = ADCC.smoothingtime
         ADCC_PF2.crate = 1 : ADCC_PF2.station = 1 : ADCC_PF2.channel = 4 : ADCC_PF2.gain = 0.4 : ADCC_PF2.offsettiming = -0.5 : ADCC_PF2.smoothingtime = ADCC.smoothingtime
-        ADCC_PF3.crate = 1 : ADCC_PF3.station = 1 : ADCC_PF3.channel = 3 : ADCC_PF3.gain = 0.024 : ADCC_PF3.offsettiming = -0.5 : ADCC_PF3.smoothingtime = ADCC.smoothingtime
+        ADCC_PF3.crate = 1 : ADCC_PF3.station = 1 : ADCC_PF3.channel = 5 : ADCC_PF3.gain = 0.024 : ADCC_PF3.offsettiming = -0.5 : ADCC_PF3.smoothingtime = ADCC.smoothingtime
     End Sub
 
 
@@ -888,8 +891,8 @@ Module DataAccess
         If ich = 1 Then Call SetNLdata(ADCC_C, ADCC_S, ADCC)
         If ich = 2 Then Call SetNLdata2(ADCC_C, ADCC_S, ADCC)
         If ReadHeader(Filename, ADCC_C) And ReadHeader(Filename, ADCC_S) Then
-            Call ReadData(Filename, ADCC_C)
-            Call ReadData(Filename, ADCC_S)
+            If Not ReadData(Filename, ADCC_C) Then Return False
+            If Not ReadData(Filename, ADCC_S) Then Return False
         Else
             Return False 'header info not found
         End If
@@ -908,8 +911,8 @@ Module DataAccess
 
         Call SetRefdata(ADCC_C, ADCC_S, ADCC)
         If ReadHeader(Filename, ADCC_C) And ReadHeader(Filename, ADCC_S) Then
-            Call ReadData(Filename, ADCC_C)
-            Call ReadData(Filename, ADCC_S)
+            If Not ReadData(Filename, ADCC_C) Then Return False
+            If Not ReadData(Filename, ADCC_S) Then Return False
         Else
             Return False 'header info not found
         End If
@@ -951,7 +954,7 @@ Module DataAccess
     Public Function Get_RF200(ByVal Filename As String, ByRef ADCC As ADCChannel, ByVal CSCText As String) As Boolean
         Call SetRF200data(CSCText, ADCC)
         If ReadHeader(Filename, ADCC) Then
-            Call ReadData(Filename, ADCC)
+            If Not ReadData(Filename, ADCC) Then Return False
         Else
             Return False 'header info not found
         End If
@@ -986,7 +989,7 @@ Module DataAccess
     Public Function Get_RF200_camac(ByVal Filename As String, ByRef ADCC As ADCChannel, ByVal CSCText As String) As Boolean
         Call SetRF200_camac(CSCText, ADCC)
         If ReadHeader(Filename, ADCC) Then
-            Call ReadData(Filename, ADCC)
+            If Not ReadData(Filename, ADCC) Then Return False
         Else
             Return False 'header info not found
         End If
@@ -1014,7 +1017,7 @@ Module DataAccess
     Public Function Get_RF(ByVal Filename As String, ByRef ADCC As ADCChannel, ByVal CSCText As String) As Boolean
         Call SetRFdata(CSCText, ADCC)
         If ReadHeader(Filename, ADCC) Then
-            Call ReadData(Filename, ADCC)
+            If Not ReadData(Filename, ADCC) Then Return False
         Else
             Return False 'header info not found
         End If
@@ -1044,7 +1047,7 @@ Module DataAccess
     Public Function Get_EC82(ByVal Filename As String, ByRef ADCC As ADCChannel, ByVal CSCText As String) As Boolean
         Call SetEC82(CSCText, ADCC)
         If ReadHeader(Filename, ADCC) Then
-            Call ReadData(Filename, ADCC)
+            If Not ReadData(Filename, ADCC) Then Return False
         Else
             Return False 'header info not found
         End If
@@ -1350,7 +1353,7 @@ Module DataAccess
     Public Function Get_GRIL(ByVal Filename As String, ByRef ADCC As ADCChannel, ByVal CSCText As String) As Boolean
         Call SetGRIL(Filename, CSCText, ADCC)
         If ReadHeader(Filename, ADCC) Then
-            Call ReadData(Filename, ADCC)
+            If Not ReadData(Filename, ADCC) Then Return False
         Else
             Return False 'header info not found
         End If

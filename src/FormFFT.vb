@@ -74,7 +74,7 @@ Public Class FormFFT
                 Next
             End If
             j = j + 1
-        Loop Until j > 1
+        Loop Until j > nn
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

@@ -20,8 +20,8 @@ Public Class FormHelp
         Dim fnumber As Int32
         fnumber = FreeFile()
         FileOpen(fnumber, filename, OpenMode.Input, OpenAccess.Read, OpenShare.Default, -1)
-        While (EOF(1) = False)
-            line = LineInput(1)
+        While (EOF(fnumber) = False)
+            line = LineInput(fnumber)
             ' LineInput drops line ends, so CR LF is added back to break lines in the multiline
             ' box.
             totline = totline + line + Chr(13) + Chr(10)

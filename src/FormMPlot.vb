@@ -159,7 +159,7 @@ Public Class FormMPlot
             ix0 = 0
             ix1 = UBound(xarr)
         Else
-            Call CheckXrange(iplot, xarr, ix0, ix1)
+            If CheckXrange(iplot, xarr, ix0, ix1) = False Then Exit Sub
         End If
 
 
@@ -466,6 +466,7 @@ Public Class FormMPlot
             Call ChangePenDash(PlotOrder(iplot), myPen)
             Call PlotCurve(iplot, Xdata, yarr, True, True, myPen, graphicsOne)
         Next
+        myPen.Dispose()
     End Sub
 
     Private Sub DrawMPlot(ByVal iplot As Integer)

@@ -11,12 +11,12 @@ Public Class FormOption
 
     Public ReadOnly Property FormOpt() As FormOptions
         Get
-            ' Parses anew on each read; CInt throws on empty or non-numeric text and rounds halves
-            ' to even, so "2.5" gives 2.
+            ' Parses anew on each read; CInt rounds halves to even, so "2.5" gives 2. Empty or
+            ' non-numeric text keeps the value the form was shown with.
             FormOpt = New FormOptions
-            FormOpt.IntervalShot = CInt(TextShotTimer.Text)
-            FormOpt.IntervalPlot = CInt(TextPlotTimer.Text)
-            FormOpt.MaxAutoShot = CInt(TextMaxAutoShot.Text)
+            FormOpt.IntervalShot = If(IsNumeric(TextShotTimer.Text), CInt(TextShotTimer.Text), IntervalShot)
+            FormOpt.IntervalPlot = If(IsNumeric(TextPlotTimer.Text), CInt(TextPlotTimer.Text), IntervalPlot)
+            FormOpt.MaxAutoShot = If(IsNumeric(TextMaxAutoShot.Text), CInt(TextMaxAutoShot.Text), MaxAutoShot)
         End Get
     End Property
 

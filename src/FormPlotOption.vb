@@ -18,15 +18,15 @@ Public Class FormPlotOption
     End Class
 
     ''' <summary>
-    ''' x0, x1 and charsize come from the text boxes, while the margins, flags and marker come from
-    ''' the fields that Set stores.
+    ''' x0, x1 and charsize come from the text boxes, or stay as shown when a box is not a number,
+    ''' while the margins, flags and marker come from the fields that Set stores.
     ''' </summary>
     ReadOnly Property PlotOpt() As PlotOption
         Get
             Dim op As New PlotOption
-            op.charsize = Textcharsize.Text
-            op.x0 = Textx0.Text
-            op.x1 = Textx1.Text
+            op.charsize = If(IsNumeric(Textcharsize.Text), CSng(Textcharsize.Text), charsizeold)
+            op.x0 = If(IsNumeric(Textx0.Text), CSng(Textx0.Text), x0old)
+            op.x1 = If(IsNumeric(Textx1.Text), CSng(Textx1.Text), x1old)
             op.xmargin0 = xm0old
             op.xmargin1 = xm1old
             op.ymargin0 = ym0old
@@ -47,9 +47,8 @@ Public Class FormPlotOption
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim margin As String = Textmargin.Text
         Dim data() As String = margin.Split(",")
-        ' At least four comma-separated parts are needed, and any extra parts are ignored.
-        ' Non-numeric text throws when converted to Single.
-        If UBound(data) > 2 Then
+        ' At least four comma-separated numbers are needed, and any extra parts are ignored.
+        If UBound(data) > 2 AndAlso IsNumeric(data(0)) AndAlso IsNumeric(data(1)) AndAlso IsNumeric(data(2)) AndAlso IsNumeric(data(3)) Then
             xm0old = data(0)
             xm1old = data(1)
             ym0old = data(2)
@@ -68,10 +67,10 @@ Public Class FormPlotOption
             flagZeroold = False
         End If
         If Checkxmarker.CheckState = CheckState.Checked Then
-            ' The marker time is stored only when checked, so unchecking keeps the previous
-            ' xmarkerold.
+            ' The marker time is stored only when checked and a number, so unchecking keeps the
+            ' previous xmarkerold.
             flagxmarkerold = True
-            xmarkerold = Textxmarker.Text
+            If IsNumeric(Textxmarker.Text) Then xmarkerold = Textxmarker.Text
         Else
             flagxmarkerold = False
         End If

@@ -119,7 +119,7 @@ Public Class FormSPlot
         Else
             LabTitle.Text = ""
         End If
-        '
+        graphicsOne.Dispose()
     End Sub
     '
 
@@ -192,6 +192,7 @@ Public Class FormSPlot
         For j = 0 To UBound(Xframe) - 1
             graphicsOne.DrawLine(pen1, xnew(j), ynew(j), xnew(j + 1), ynew(j + 1))
         Next j
+        pen1.Dispose()
     End Sub
     '
     Private Sub Plot1D0(ByVal xw As Integer, ByVal yw As Integer, ByVal x0 As Single, ByVal x1 As Single, _
@@ -241,7 +242,7 @@ Public Class FormSPlot
                 graphicsOne.DrawLine(pen1, xnew(j), ynew(j), xnew(j + 1), ynew(j + 1))
             Next j
         End If
-        '
+        pen1.Dispose()
     End Sub
     '
 
@@ -290,7 +291,8 @@ Public Class FormSPlot
                 graphicsOne.DrawLine(pen1, xnew(j), ynew(j), xnew(j + 1), ynew(j + 1))
             Next j
             'Magenta Error bars
-            For j = 0 To UBound(Ydata)
+            ReDim YdataPlus(UBound(Ydata2)) : ReDim YdataMinus(UBound(Ydata2))
+            For j = 0 To UBound(Ydata2)
                 YdataPlus(j) = Ydata2(j) + dYdata2(j)
                 YdataMinus(j) = Ydata2(j) - dYdata2(j)
             Next j
@@ -309,7 +311,8 @@ Public Class FormSPlot
                 graphicsOne.DrawLine(pen1, xnew(j), ynew(j), xnew(j + 1), ynew(j + 1))
             Next j
             'Green Error bars
-            For j = 0 To UBound(Ydata)
+            ReDim YdataPlus(UBound(Ydata3)) : ReDim YdataMinus(UBound(Ydata3))
+            For j = 0 To UBound(Ydata3)
                 YdataPlus(j) = Ydata3(j) + dYdata3(j)
                 YdataMinus(j) = Ydata3(j) - dYdata3(j)
             Next j
@@ -328,7 +331,8 @@ Public Class FormSPlot
                 graphicsOne.DrawLine(pen1, xnew(j), ynew(j), xnew(j + 1), ynew(j + 1))
             Next j
             'Gray Error bars
-            For j = 0 To UBound(Ydata)
+            ReDim YdataPlus(UBound(Ydata4)) : ReDim YdataMinus(UBound(Ydata4))
+            For j = 0 To UBound(Ydata4)
                 YdataPlus(j) = Ydata4(j) + dYdata4(j)
                 YdataMinus(j) = Ydata4(j) - dYdata4(j)
             Next j
@@ -338,7 +342,7 @@ Public Class FormSPlot
                 graphicsOne.DrawLine(pen1, xnew(j), ynew1(j), xnew(j), ynew2(j))
             Next j
         End If
-
+        pen1.Dispose()
     End Sub
 
     '
@@ -446,7 +450,7 @@ Public Class FormSPlot
                 graphicsOne.DrawLine(pen1, xnew(j), ynew(j), xnew(j + 1), ynew(j + 1))
             Next j
         End If
-
+        pen1.Dispose()
     End Sub
     '
     Private Sub Callevel(ByVal Zdata(,) As Single, ByRef Ldata() As Single, ByRef Lfactor As Single)
@@ -640,7 +644,9 @@ Public Class FormSPlot
         xb1 = xw * (5.0 / 6.0)
         yb1 = -yw * (2.0 / 3.0)
         ' On return j is the index of the last point kept, not the count. It is -1 when no point
-        ' lies in the x range, and callers' loops from 0 to j-1 then draw nothing.
+        ' lies in the x range, and callers' loops from 0 to j-1 then draw nothing. The buffers
+        ' take the size of the input, so every point in the x range has its place.
+        ReDim xnew(UBound(xold)) : ReDim ynew(UBound(xold))
         j = 0
         For i = 0 To UBound(xold)
 
@@ -735,7 +741,12 @@ Public Class FormSPlot
         x0range = boxx0.Text
         x1range = boxx1.Text
         filenames = "C:\Documents and Settings\plotuser\デスクトップ\" + LabTitle.Text + ".txt"
-        FileOpen(1, filenames, OpenMode.Output)
+        Try
+            FileOpen(1, filenames, OpenMode.Output)
+        Catch ex As Exception
+            MessageBox.Show("Cannot save " + filenames)
+            Exit Sub
+        End Try
         ' The first line holds the x range written. Only series 1 points inside that range follow
         ' it.
         PrintLine(1, x0range, x1range)

@@ -36,32 +36,35 @@ Module camac_sheet
             Return False
         End Try
 
-        'Find !Data line
-        tempstr = LineInput(ifile)
-        ' Spaces around the marker are allowed.
-        Do While tempstr.Trim <> "!Data"
+        Try
+            'Find !Data line
             tempstr = LineInput(ifile)
-        Loop
+            ' Spaces around the marker are allowed. A sheet without the marker is not read.
+            Do While tempstr.Trim <> "!Data"
+                If EOF(ifile) Then Return False
+                tempstr = LineInput(ifile)
+            Loop
 
-        'first blank line
-        tempstr = LineInput(ifile)
-
-        i = 0
-        Do While (Not EOF(ifile))
+            'first blank line
             tempstr = LineInput(ifile)
 
-            'get first character
-            texttemp = tempstr.Split(",")
-            If (Mid(texttemp(0), 1, 1) <> ";") Then
+            i = 0
+            Do While (Not EOF(ifile))
+                tempstr = LineInput(ifile)
 
-                ' MInfo must already hold at least as many elements as there are data rows, which
-                ' fill it in order from index 0.
-                Call Extract_camac_info(texttemp, MInfo(i))
-                i = i + 1
-            End If
-        Loop
+                'get first character; blank lines are skipped
+                texttemp = tempstr.Split(",")
+                If (Mid(texttemp(0), 1, 1) <> ";") And tempstr.Trim <> "" Then
 
-        FileClose(ifile)
+                    ' MInfo must already hold at least as many elements as there are data rows,
+                    ' which fill it in order from index 0.
+                    Call Extract_camac_info(texttemp, MInfo(i))
+                    i = i + 1
+                End If
+            Loop
+        Finally
+            FileClose(ifile)
+        End Try
 
         ' Shrinks the array to the rows actually read; with no data rows the upper bound becomes
         ' -1, leaving it empty.

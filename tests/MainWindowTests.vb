@@ -79,7 +79,7 @@ Public Class MainWindowTests
                     Sub(f)
                         Dim opt = DirectCast(f, FormOption)
                         Assert.Equal({"30", "600", "10"}, {opt.TextShotTimer.Text, opt.TextPlotTimer.Text, opt.TextMaxAutoShot.Text})
-                        opt.TextShotTimer.Text = "5" : opt.TextMaxAutoShot.Text = "1"
+                        opt.TextShotTimer.Text = "5" : opt.TextPlotTimer.Text = "" : opt.TextMaxAutoShot.Text = "1"
                         opt.Button1.PerformClick()
                     End Sub)
         main.CheckAuto.Checked = True
@@ -94,6 +94,7 @@ Public Class MainWindowTests
         Raise(main, "TimerShot_Tick")
         Assert.Equal("104", main.TextShot.Text)
         Assert.Equal({104}, OpenPlots().Single().shotnumber)
+        Assert.Equal(600, OpenPlots().Single().IntervalPlot)
         Assert.False(main.CheckAuto.Checked)
         Assert.False(main.TimerShot.Enabled)
     End Sub

@@ -99,6 +99,23 @@ Public Class MultiPlotTests
                     End Sub)
         Assert.Equal("7", shown)
         Assert.Equal({5.0F, 20.0F}, {plot.x0init, plot.x1init})
+
+        ' Boxes that are not numbers keep what the window had.
+        Dim typed = False
+        Dim texts = WithDialogs(Sub() plot.MenuItem4.PerformClick(),
+                                Sub(f)
+                                    If TypeOf f IsNot FormPlotOption Then
+                                        f.Close()
+                                    ElseIf Not typed Then
+                                        typed = True
+                                        Dim o = DirectCast(f, FormPlotOption)
+                                        o.Textx0.Text = "" : o.Textcharsize.Text = "big" : o.Textmargin.Text = "a, b, c, d"
+                                        o.BeginInvoke(New Action(AddressOf o.Button1.PerformClick))
+                                    End If
+                                End Sub)
+        Assert.Contains("Error in margin ", texts)
+        Assert.Equal({5.0F, 20.0F, 10.0F}, {plot.x0init, plot.x1init, plot.charsize})
+        Assert.Equal({0.1F, 0.05F, 0.2F, 0.05F}, {plot.xmargin0, plot.xmargin1, plot.ymargin0, plot.ymargin1})
     End Sub
 
     <Fact>
@@ -176,6 +193,15 @@ Public Class MultiPlotTests
         Raise(plot, "FormMPlot_KeyDown", New KeyEventArgs(Keys.R))
         Assert.Equal({0.0F, 25.0F}, {plot.x0(0), plot.x1(0)})
         Assert.True(plot.AutoYRange(0))
+
+        ' A zoom in the margin right of the frame lies wholly after the last sample. The window
+        ' moves left so that the margin is on the screen.
+        plot.Left = -400
+        PointAt(0, 25.3, 0.5)
+        Raise(plot, "FormMPlot_MouseDown1", mouse)
+        PointAt(0, 26, 0.9)
+        Raise(plot, "FormMPlot_MouseUp", mouse)
+        Assert.True(plot.x0(0) > plot.Xdata(2500))
     End Sub
 
     <Fact>

@@ -69,17 +69,20 @@ Public Class SignalCodeTests
         Near(-1.5 * 0.77 * 140 / 104, ValueAt(file, "_NL2140", 15, offset:=0), 0.01)
         ' Before the start time of an off code the phase is that of the plain code.
         Near(ValueAt(file, "_NL104", 5, offset:=0), ValueAt(file, "_NL104off010120", 5, offset:=0), 0.0001)
+        Assert.Equal(Read(file, "_NL104").data.Length, Read(file, "_NL104off010120").data.Length)
     End Sub
 
     <Fact>
-    Public Sub IpcorrectCorrectsByTfAlwaysAndByPf2InItsShotRange()
-        ' TF, Ip and PF2 step to 1 after their gains -0.15, 0.174 and 0.4.
-        Dim volts = StepTo(Function(c, s, ch) If(ch = 1, -0.15, If(ch = 6, 0.174, If(ch = 4, 0.4, 0))))
+    Public Sub IpcorrectCorrectsByTfAlwaysAndByPfInTheirShotRanges()
+        ' TF, Ip, PF2 and PF3 step to 1 after their gains -0.15, 0.174, 0.4 and 0.024; PF1 stays 0.
+        Dim volts = StepTo(Function(c, s, ch) If(ch = 1, -0.15, If(ch = 6, 0.174, If(ch = 4, 0.4, If(ch = 5, 0.024, 0)))))
         Dim tf = Math.Exp(-199.5 * 0.01 / 1.56)
         Dim pf2 = Math.Exp(-999.5 * 0.01 / 5.3)
+        Dim pf3 = Math.Exp(-1499.5 * 0.01 / 5.7)
         Dim outside = 1 - (-2.26 + 3.8 * tf) / 10
         Near(outside, ValueAt(Shot(50000, volts, New AdcModule(1, 1, 13, 6)), "_Ipcorrect", 15))
         Near(outside - (-2.7 + 9.2 * pf2) / 10, ValueAt(Shot(43940, volts, New AdcModule(1, 1, 13, 6)), "_Ipcorrect", 15))
+        Near(outside - (0.32 - 0.9 * pf3) / 10, ValueAt(Shot(43900, volts, New AdcModule(1, 1, 13, 6)), "_Ipcorrect", 15))
     End Sub
 
     <Fact>
@@ -148,6 +151,7 @@ Public Class SignalCodeTests
         Assert.False(GetData(file, "XYZ", 1, -100, 0, MInfo, ADCC))
         Assert.False(GetData(file, "5_5_1", 1, -100, 0, MInfo, ADCC))
         Assert.False(GetData(file & "x", "1_1_1", 1, -100, 0, MInfo, ADCC))
+        Assert.False(ReadData(Path.Combine(Data, "missing", "N00208"), ADCC))
 
         Dim empty = New AdcModule(1, 1, 10, 2) With {.Samples = 0}
         Assert.False(GetData(Shot(209, Function(c, s, ch, t) 0.1, empty), "1_1_1", 1, -100, 0, MInfo, ADCC))

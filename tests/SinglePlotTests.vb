@@ -33,6 +33,11 @@ Public Class SinglePlotTests
         Assert.Equal({2, 1, 2}, {sheet(index).Crate, sheet(index).Station, sheet(index).Channel})
         Assert.False(search_camac("OP7", sheet, index))
         Assert.Equal("OP8", sheet(index).name)
+
+        ' A blank line in the data part is passed over.
+        File.WriteAllLines(Path.Combine(Root, "blank.dat"), {"!Data", "", "A,0,0,0,0,1,2,3,1,1,0,0", "", "B,0,0,0,0,4,5,6,1,1,0,0", ""})
+        Assert.True(read_camac_sheet(Root, sheet, "/blank.dat"))
+        Assert.Equal({"A", "B"}, sheet.Select(Function(m) m.name))
     End Sub
 
     <Fact>
@@ -57,10 +62,15 @@ Public Class SinglePlotTests
         Assert.Equal({2.0F, 6.0F, 0.0F, 40.0F}, {f.Rangex0, f.Rangex1, f.Rangey0, f.Rangey1})
 
         f.Save.PerformClick()
-        Dim lines = File.ReadAllLines(Path.Combine(Root, "C:", "Documents and Settings", "plotuser", "デスクトップ", "square.txt"))
+        Dim desktop = Path.Combine(Root, "C:", "Documents and Settings", "plotuser", "デスクトップ")
+        Dim lines = File.ReadAllLines(Path.Combine(desktop, "square.txt"))
         Dim numbers = lines.Select(Function(l) l.Split({" "c, vbTab}, StringSplitOptions.RemoveEmptyEntries).Select(Function(v) CSng(v)).ToArray()).ToArray()
         Assert.Equal({2.0F, 6.0F}, numbers(0))
         Assert.Equal(Enumerable.Range(2, 5).Select(Function(i) New Single() {i, i * i}), numbers.Skip(1))
+        ' Without the Desktop folder Save says so.
+        Directory.Delete(desktop, True)
+        Assert.StartsWith("Cannot save ", Assert.Single(WithDialogs(Sub() f.Save.PerformClick())))
+        Directory.CreateDirectory(desktop)
 
         ' Two clicks at a quarter and at three quarters of the box zoom to 3..5 and 10..30.
         For Each fraction In {0.25, 0.75}
@@ -75,6 +85,12 @@ Public Class SinglePlotTests
         Dim g = Splot()
         g.Back.PerformClick()
         Assert.Equal({-5.0F, 15.0F}, {g.Rangex0, g.Rangex1})
+
+        ' A series of more than 50001 points is drawn.
+        Dim many = Enumerable.Range(0, 60000).Select(Function(i) CSng(i)).ToArray()
+        Eplot1(many, many, "many")
+        Dim h = Splot()
+        Raise(h, "FormSPlot_Paint", New PaintEventArgs(h.CreateGraphics(), h.ClientRectangle))
     End Sub
 
     <Fact>
@@ -97,6 +113,10 @@ Public Class SinglePlotTests
         f = Splot()
         Assert.True(f.FlagErrorbar And f.FlagYdata2)
         Assert.Same(x, f.dYdata)
+        ' A second series with error bars may be shorter than the first.
+        Dim shorter() As Single = {0, 1}
+        f.Xdata2 = shorter : f.Ydata2 = shorter : f.dYdata2 = shorter
+        Raise(f, "FormSPlot_Paint", New PaintEventArgs(f.CreateGraphics(), f.ClientRectangle))
 
         Profile1(x, z, "cut")
         f = Splot()
