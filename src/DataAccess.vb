@@ -90,8 +90,7 @@ Module DataAccess
         If Not ReadHeader(filename, ADCC) Then
             Return False 'header info not found
         Else
-            If Not ReadData(filename, ADCC) Then Return False
-            Return True
+            Return ReadData(filename, ADCC)
         End If
     End Function
 

@@ -204,8 +204,6 @@ Public Class FormSPlot
         Dim pen1 As Pen
         Dim NPoint As Integer
         '
-        ReDim xnew(50000)
-        ReDim ynew(50000)
         pen1 = New Pen(Color.Red)
         pen1.Width() = 1
         '
@@ -255,10 +253,6 @@ Public Class FormSPlot
         Dim pen1 As Pen
         Dim NPoint As Integer
         '
-        ReDim xnew(50000)
-        ReDim ynew1(50000)
-        ReDim ynew2(50000)
-        ReDim ynew(50000)
         pen1 = New Pen(Color.Red)
         ReDim YdataPlus(UBound(Ydata))
         ReDim YdataMinus(UBound(Ydata))
@@ -358,8 +352,6 @@ Public Class FormSPlot
         Dim ynew() As Integer
         Dim Xline(), Yline() As Single
         '
-        ReDim xnew(50000)
-        ReDim ynew(50000)
         pen1 = New Pen(Color.Red)
         pen1.Width() = 1
         ReDim Xline(3)
