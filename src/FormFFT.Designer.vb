@@ -18,10 +18,10 @@ Partial Class FormFFT
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
     Friend WithEvents DoTest As System.Windows.Forms.Button
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents ButtonCamacSheet As System.Windows.Forms.Button
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.DoTest = New System.Windows.Forms.Button
-        Me.Button1 = New System.Windows.Forms.Button
+        Me.ButtonCamacSheet = New System.Windows.Forms.Button
         Me.SuspendLayout()
         '
         'DoTest
@@ -32,19 +32,19 @@ Partial Class FormFFT
         Me.DoTest.TabIndex = 0
         Me.DoTest.Text = "Do Test"
         '
-        'Button1
+        'ButtonCamacSheet
         '
-        Me.Button1.Location = New System.Drawing.Point(24, 56)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(96, 23)
-        Me.Button1.TabIndex = 1
-        Me.Button1.Text = "camac_sheet"
+        Me.ButtonCamacSheet.Location = New System.Drawing.Point(24, 56)
+        Me.ButtonCamacSheet.Name = "ButtonCamacSheet"
+        Me.ButtonCamacSheet.Size = New System.Drawing.Size(96, 23)
+        Me.ButtonCamacSheet.TabIndex = 1
+        Me.ButtonCamacSheet.Text = "camac_sheet"
         '
         'FormFFT
         '
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 12)
         Me.ClientSize = New System.Drawing.Size(292, 266)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.ButtonCamacSheet)
         Me.Controls.Add(Me.DoTest)
         Me.Name = "FormFFT"
         Me.Text = "FormFFT"

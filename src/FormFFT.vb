@@ -1,8 +1,8 @@
 Option Strict On
 
 ''' <summary>
-''' Developer test window: DoTest transforms a sampled sine wave, and Button1 looks up one table
-''' entry.
+''' Developer test window: DoTest transforms a sampled sine wave, and ButtonCamacSheet looks up
+''' one table entry.
 ''' </summary>
 Public Class FormFFT
 
@@ -77,7 +77,7 @@ Public Class FormFFT
         Loop Until j > nn
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub ButtonCamacSheet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonCamacSheet.Click
         Dim answer As Int32
         Dim m2info(100) As ModuleStructure.MagInfo
         camac_sheet.read_camac_sheet(startdir, m2info, "\camac_sheet.dat")

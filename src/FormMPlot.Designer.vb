@@ -12,12 +12,12 @@ Partial Class FormMPlot
         MyBase.Dispose(disposing)
     End Sub
     Friend WithEvents MainMenu1 As System.Windows.Forms.MainMenu
-    Friend WithEvents MenuItem1 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem2 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem3 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuFile As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuPlot As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuHelp As System.Windows.Forms.MenuItem
     Friend WithEvents MenuSave As System.Windows.Forms.MenuItem
     Friend WithEvents MenuFileClose As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem4 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuOption As System.Windows.Forms.MenuItem
     Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
     Friend WithEvents Menucolor As System.Windows.Forms.MenuItem
     Friend WithEvents TimerPlot As System.Windows.Forms.Timer
@@ -26,8 +26,8 @@ Partial Class FormMPlot
     Friend WithEvents MenuTimeSlice As System.Windows.Forms.MenuItem
     Friend WithEvents MenuHelpTimeSlice As System.Windows.Forms.MenuItem
     Friend WithEvents MenuHelpKeys As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem5 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem6 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuReplot As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuZoom As System.Windows.Forms.MenuItem
     Friend WithEvents MenuHelpStatistics As System.Windows.Forms.MenuItem
 
     'Required by the Windows Form Designer
@@ -40,20 +40,20 @@ Partial Class FormMPlot
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
         Me.MainMenu1 = New System.Windows.Forms.MainMenu(Me.components)
-        Me.MenuItem1 = New System.Windows.Forms.MenuItem
+        Me.MenuFile = New System.Windows.Forms.MenuItem
         Me.MenuSave = New System.Windows.Forms.MenuItem
         Me.MenuFileClose = New System.Windows.Forms.MenuItem
-        Me.MenuItem2 = New System.Windows.Forms.MenuItem
-        Me.MenuItem4 = New System.Windows.Forms.MenuItem
+        Me.MenuPlot = New System.Windows.Forms.MenuItem
+        Me.MenuOption = New System.Windows.Forms.MenuItem
         Me.Menucolor = New System.Windows.Forms.MenuItem
         Me.MenuTimeSlice = New System.Windows.Forms.MenuItem
-        Me.MenuItem3 = New System.Windows.Forms.MenuItem
+        Me.MenuHelp = New System.Windows.Forms.MenuItem
         Me.MenuHelpZoom = New System.Windows.Forms.MenuItem
         Me.MenuHelpTimeSlice = New System.Windows.Forms.MenuItem
         Me.MenuHelpStatistics = New System.Windows.Forms.MenuItem
         Me.MenuHelpKeys = New System.Windows.Forms.MenuItem
-        Me.MenuItem5 = New System.Windows.Forms.MenuItem
-        Me.MenuItem6 = New System.Windows.Forms.MenuItem
+        Me.MenuReplot = New System.Windows.Forms.MenuItem
+        Me.MenuZoom = New System.Windows.Forms.MenuItem
         Me.SaveFileDialog1 = New System.Windows.Forms.SaveFileDialog
         Me.TimerPlot = New System.Windows.Forms.Timer(Me.components)
         Me.SaveFileDialog2 = New System.Windows.Forms.SaveFileDialog
@@ -61,13 +61,13 @@ Partial Class FormMPlot
         '
         'MainMenu1
         '
-        Me.MainMenu1.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItem1, Me.MenuItem2, Me.MenuItem3, Me.MenuItem5, Me.MenuItem6})
+        Me.MainMenu1.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuFile, Me.MenuPlot, Me.MenuHelp, Me.MenuReplot, Me.MenuZoom})
         '
-        'MenuItem1
+        'MenuFile
         '
-        Me.MenuItem1.Index = 0
-        Me.MenuItem1.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuSave, Me.MenuFileClose})
-        Me.MenuItem1.Text = "File"
+        Me.MenuFile.Index = 0
+        Me.MenuFile.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuSave, Me.MenuFileClose})
+        Me.MenuFile.Text = "File"
         '
         'MenuSave
         '
@@ -81,17 +81,17 @@ Partial Class FormMPlot
         Me.MenuFileClose.Shortcut = System.Windows.Forms.Shortcut.CtrlW
         Me.MenuFileClose.Text = "Close"
         '
-        'MenuItem2
+        'MenuPlot
         '
-        Me.MenuItem2.Index = 1
-        Me.MenuItem2.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuItem4, Me.Menucolor, Me.MenuTimeSlice})
-        Me.MenuItem2.Text = "plot"
+        Me.MenuPlot.Index = 1
+        Me.MenuPlot.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuOption, Me.Menucolor, Me.MenuTimeSlice})
+        Me.MenuPlot.Text = "plot"
         '
-        'MenuItem4
+        'MenuOption
         '
-        Me.MenuItem4.Index = 0
-        Me.MenuItem4.Shortcut = System.Windows.Forms.Shortcut.CtrlO
-        Me.MenuItem4.Text = "Option"
+        Me.MenuOption.Index = 0
+        Me.MenuOption.Shortcut = System.Windows.Forms.Shortcut.CtrlO
+        Me.MenuOption.Text = "Option"
         '
         'Menucolor
         '
@@ -105,12 +105,12 @@ Partial Class FormMPlot
         Me.MenuTimeSlice.Shortcut = System.Windows.Forms.Shortcut.CtrlT
         Me.MenuTimeSlice.Text = "TimeSlice"
         '
-        'MenuItem3
+        'MenuHelp
         '
-        Me.MenuItem3.Index = 2
-        Me.MenuItem3.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuHelpZoom, Me.MenuHelpTimeSlice, Me.MenuHelpStatistics, Me.MenuHelpKeys})
-        Me.MenuItem3.Shortcut = System.Windows.Forms.Shortcut.CtrlH
-        Me.MenuItem3.Text = "Help"
+        Me.MenuHelp.Index = 2
+        Me.MenuHelp.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.MenuHelpZoom, Me.MenuHelpTimeSlice, Me.MenuHelpStatistics, Me.MenuHelpKeys})
+        Me.MenuHelp.Shortcut = System.Windows.Forms.Shortcut.CtrlH
+        Me.MenuHelp.Text = "Help"
         '
         'MenuHelpZoom
         '
@@ -132,17 +132,17 @@ Partial Class FormMPlot
         Me.MenuHelpKeys.Index = 3
         Me.MenuHelpKeys.Text = "Keys"
         '
-        'MenuItem5
+        'MenuReplot
         '
-        Me.MenuItem5.Index = 3
-        Me.MenuItem5.Shortcut = System.Windows.Forms.Shortcut.CtrlR
-        Me.MenuItem5.Text = "Replot"
+        Me.MenuReplot.Index = 3
+        Me.MenuReplot.Shortcut = System.Windows.Forms.Shortcut.CtrlR
+        Me.MenuReplot.Text = "Replot"
         '
-        'MenuItem6
+        'MenuZoom
         '
-        Me.MenuItem6.Index = 4
-        Me.MenuItem6.Shortcut = System.Windows.Forms.Shortcut.CtrlZ
-        Me.MenuItem6.Text = "Zoom is Off"
+        Me.MenuZoom.Index = 4
+        Me.MenuZoom.Shortcut = System.Windows.Forms.Shortcut.CtrlZ
+        Me.MenuZoom.Text = "Zoom is Off"
         '
         'TimerPlot
         '

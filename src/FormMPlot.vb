@@ -728,7 +728,7 @@ y1 As Single, ByVal unitx As Single, ByVal unity As Single, ByRef XGrid() As Sin
 
 
 
-    Private Sub MenuItem4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem4.Click
+    Private Sub MenuOption_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuOption.Click
         Dim PlotOpt As FormPlotOption.PlotOption
 
         Dim fmPlotOpt As New FormPlotOption
@@ -813,7 +813,7 @@ y1 As Single, ByVal unitx As Single, ByVal unity As Single, ByRef XGrid() As Sin
         flagstat = False
         flagclosing = False
         TimerPlot.Interval = IntervalPlot * 1000
-        MenuItem6.Text = "Zoom is Off"
+        MenuZoom.Text = "Zoom is Off"
     End Sub
 
     Private Function FindPlotWindow(ByVal xmouse As Integer, ByVal ymouse As Integer) As Integer
@@ -872,11 +872,11 @@ y1 As Single, ByVal unitx As Single, ByVal unity As Single, ByRef XGrid() As Sin
         Call Close()
     End Sub
 
-    Private Sub FormMPlot_MouseDown1(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
+    Private Sub FormMPlot_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
         ' The zoom mode lives only in this menu caption. The handlers compare the exact texts
         ' "Zoom is On" and "Zoom is Off", so the caption and these comparisons must change
         ' together.
-        If MenuItem6.Text = "Zoom is On" Then
+        If MenuZoom.Text = "Zoom is On" Then
             ' Converts the screen position to drawing coordinates with fixed offsets. Every mouse
             ' and key handler uses the same offsets, and they must stay in step.
             xmouse0 = sender.MousePosition.X - Left - 3
@@ -891,14 +891,14 @@ y1 As Single, ByVal unitx As Single, ByVal unity As Single, ByRef XGrid() As Sin
                     flagMouse = True
                 End With
             Else
-                MenuItem6.Text = "Zoom is On"
+                MenuZoom.Text = "Zoom is On"
             End If
         End If
 
     End Sub
 
     Private Sub FormMPlot_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
-        If MenuItem6.Text = "Zoom is Off" Then Exit Sub
+        If MenuZoom.Text = "Zoom is Off" Then Exit Sub
         ' xmouse0 is reset to 0 after a completed zoom, so a release without a fresh press is
         ' ignored.
         If xmouse0 <= 0 Or ymouse0 <= 0 Or iplot0 < 0 Then Exit Sub
@@ -911,7 +911,7 @@ y1 As Single, ByVal unitx As Single, ByVal unity As Single, ByRef XGrid() As Sin
         iplot = Findxy(xmouse, ymouse, xpoint, ypoint)
         ' Releasing in a different panel cancels the zoom and also switches zoom mode off.
         If iplot0 <> iplot Then
-            MenuItem6.Text = "Zoom is Off"
+            MenuZoom.Text = "Zoom is Off"
             Exit Sub
         End If
 
@@ -1269,16 +1269,16 @@ y1 As Single, ByVal unitx As Single, ByVal unity As Single, ByRef XGrid() As Sin
         FMHelp.ShowDialog(Me)
     End Sub
 
-    Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
+    Private Sub MenuReplot_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuReplot.Click
         Me.Refresh()
 
     End Sub
 
-    Private Sub MenuItem6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem6.Click
-        If MenuItem6.Text = "Zoom is On" Then
-            MenuItem6.Text = "Zoom is Off"
+    Private Sub MenuZoom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuZoom.Click
+        If MenuZoom.Text = "Zoom is On" Then
+            MenuZoom.Text = "Zoom is Off"
         Else
-            MenuItem6.Text = "Zoom is On"
+            MenuZoom.Text = "Zoom is On"
         End If
 
     End Sub

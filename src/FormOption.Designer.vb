@@ -19,8 +19,8 @@ Partial Class FormOption
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents TextPlotTimer As System.Windows.Forms.TextBox
-    Friend WithEvents Button1 As System.Windows.Forms.Button
-    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents ButtonSet As System.Windows.Forms.Button
+    Friend WithEvents ButtonCancel As System.Windows.Forms.Button
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
@@ -28,8 +28,8 @@ Partial Class FormOption
         Me.Label1 = New System.Windows.Forms.Label
         Me.Label2 = New System.Windows.Forms.Label
         Me.TextPlotTimer = New System.Windows.Forms.TextBox
-        Me.Button1 = New System.Windows.Forms.Button
-        Me.Button2 = New System.Windows.Forms.Button
+        Me.ButtonSet = New System.Windows.Forms.Button
+        Me.ButtonCancel = New System.Windows.Forms.Button
         Me.Label3 = New System.Windows.Forms.Label
         Me.TextMaxAutoShot = New System.Windows.Forms.TextBox
         Me.SuspendLayout()
@@ -66,27 +66,27 @@ Partial Class FormOption
         Me.TextPlotTimer.Size = New System.Drawing.Size(48, 19)
         Me.TextPlotTimer.TabIndex = 2
         '
-        'Button1
+        'ButtonSet
         '
-        Me.Button1.BackColor = System.Drawing.SystemColors.ControlLight
-        Me.Button1.DialogResult = System.Windows.Forms.DialogResult.OK
-        Me.Button1.Location = New System.Drawing.Point(8, 86)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(48, 24)
-        Me.Button1.TabIndex = 4
-        Me.Button1.Text = "Set"
-        Me.Button1.UseVisualStyleBackColor = False
+        Me.ButtonSet.BackColor = System.Drawing.SystemColors.ControlLight
+        Me.ButtonSet.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.ButtonSet.Location = New System.Drawing.Point(8, 86)
+        Me.ButtonSet.Name = "ButtonSet"
+        Me.ButtonSet.Size = New System.Drawing.Size(48, 24)
+        Me.ButtonSet.TabIndex = 4
+        Me.ButtonSet.Text = "Set"
+        Me.ButtonSet.UseVisualStyleBackColor = False
         '
-        'Button2
+        'ButtonCancel
         '
-        Me.Button2.BackColor = System.Drawing.SystemColors.ControlDark
-        Me.Button2.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.Button2.Location = New System.Drawing.Point(80, 86)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(48, 24)
-        Me.Button2.TabIndex = 5
-        Me.Button2.Text = "Cancel"
-        Me.Button2.UseVisualStyleBackColor = False
+        Me.ButtonCancel.BackColor = System.Drawing.SystemColors.ControlDark
+        Me.ButtonCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.ButtonCancel.Location = New System.Drawing.Point(80, 86)
+        Me.ButtonCancel.Name = "ButtonCancel"
+        Me.ButtonCancel.Size = New System.Drawing.Size(48, 24)
+        Me.ButtonCancel.TabIndex = 5
+        Me.ButtonCancel.Text = "Cancel"
+        Me.ButtonCancel.UseVisualStyleBackColor = False
         '
         'Label3
         '
@@ -112,8 +112,8 @@ Partial Class FormOption
         Me.ControlBox = False
         Me.Controls.Add(Me.Label3)
         Me.Controls.Add(Me.TextMaxAutoShot)
-        Me.Controls.Add(Me.Button2)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.ButtonCancel)
+        Me.Controls.Add(Me.ButtonSet)
         Me.Controls.Add(Me.Label2)
         Me.Controls.Add(Me.TextPlotTimer)
         Me.Controls.Add(Me.Label1)

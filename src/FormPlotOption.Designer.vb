@@ -18,7 +18,7 @@ Partial Class FormPlotOption
 
     Friend WithEvents ButtonCancel As System.Windows.Forms.Button
     Friend WithEvents Textcharsize As System.Windows.Forms.TextBox
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents ButtonSet As System.Windows.Forms.Button
     Friend WithEvents Textx0 As System.Windows.Forms.TextBox
     Friend WithEvents Textx1 As System.Windows.Forms.TextBox
     Friend WithEvents Label1 As System.Windows.Forms.Label
@@ -34,7 +34,7 @@ Partial Class FormPlotOption
     Friend WithEvents Checkxmarker As System.Windows.Forms.CheckBox
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents TextData As System.Windows.Forms.TextBox
-    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents ButtonPickUp As System.Windows.Forms.Button
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
@@ -42,7 +42,7 @@ Partial Class FormPlotOption
     Private Sub InitializeComponent()
         Me.ButtonCancel = New System.Windows.Forms.Button
         Me.Textcharsize = New System.Windows.Forms.TextBox
-        Me.Button1 = New System.Windows.Forms.Button
+        Me.ButtonSet = New System.Windows.Forms.Button
         Me.Textx0 = New System.Windows.Forms.TextBox
         Me.Textx1 = New System.Windows.Forms.TextBox
         Me.Label1 = New System.Windows.Forms.Label
@@ -58,7 +58,7 @@ Partial Class FormPlotOption
         Me.Label6 = New System.Windows.Forms.Label
         Me.Label7 = New System.Windows.Forms.Label
         Me.TextData = New System.Windows.Forms.TextBox
-        Me.Button2 = New System.Windows.Forms.Button
+        Me.ButtonPickUp = New System.Windows.Forms.Button
         Me.SuspendLayout()
         '
         'ButtonCancel
@@ -79,16 +79,16 @@ Partial Class FormPlotOption
         Me.Textcharsize.TabIndex = 2
         Me.Textcharsize.Text = "12"
         '
-        'Button1
+        'ButtonSet
         '
-        Me.Button1.BackColor = System.Drawing.Color.Lime
-        Me.Button1.DialogResult = System.Windows.Forms.DialogResult.OK
-        Me.Button1.ForeColor = System.Drawing.SystemColors.ControlText
-        Me.Button1.Location = New System.Drawing.Point(16, 0)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(48, 24)
-        Me.Button1.TabIndex = 1
-        Me.Button1.Text = "Set"
+        Me.ButtonSet.BackColor = System.Drawing.Color.Lime
+        Me.ButtonSet.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.ButtonSet.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.ButtonSet.Location = New System.Drawing.Point(16, 0)
+        Me.ButtonSet.Name = "ButtonSet"
+        Me.ButtonSet.Size = New System.Drawing.Size(48, 24)
+        Me.ButtonSet.TabIndex = 1
+        Me.ButtonSet.Text = "Set"
         '
         'Textx0
         '
@@ -234,15 +234,15 @@ Partial Class FormPlotOption
         Me.TextData.TabIndex = 22
         Me.TextData.Text = "Data Sheet"
         '
-        'Button2
+        'ButtonPickUp
         '
-        Me.Button2.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(128, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.Button2.ForeColor = System.Drawing.SystemColors.HighlightText
-        Me.Button2.Location = New System.Drawing.Point(168, 0)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(56, 24)
-        Me.Button2.TabIndex = 23
-        Me.Button2.Text = "PickUp"
+        Me.ButtonPickUp.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(128, Byte), Integer), CType(CType(255, Byte), Integer))
+        Me.ButtonPickUp.ForeColor = System.Drawing.SystemColors.HighlightText
+        Me.ButtonPickUp.Location = New System.Drawing.Point(168, 0)
+        Me.ButtonPickUp.Name = "ButtonPickUp"
+        Me.ButtonPickUp.Size = New System.Drawing.Size(56, 24)
+        Me.ButtonPickUp.TabIndex = 23
+        Me.ButtonPickUp.Text = "PickUp"
         '
         'FormPlotOption
         '
@@ -250,7 +250,7 @@ Partial Class FormPlotOption
         Me.BackColor = System.Drawing.SystemColors.ActiveCaption
         Me.ClientSize = New System.Drawing.Size(266, 224)
         Me.ControlBox = False
-        Me.Controls.Add(Me.Button2)
+        Me.Controls.Add(Me.ButtonPickUp)
         Me.Controls.Add(Me.TextData)
         Me.Controls.Add(Me.Textxmarker)
         Me.Controls.Add(Me.Checkxmarker)
@@ -267,7 +267,7 @@ Partial Class FormPlotOption
         Me.Controls.Add(Me.Label3)
         Me.Controls.Add(Me.Label2)
         Me.Controls.Add(Me.Label1)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.ButtonSet)
         Me.Controls.Add(Me.ButtonCancel)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.Name = "FormPlotOption"

@@ -44,7 +44,7 @@ Public Class FormPlotOption
         Me.Close()
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub ButtonSet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonSet.Click
         Dim margin As String = Textmargin.Text
         Dim data() As String = margin.Split(",")
         ' At least four comma-separated numbers are needed, and any extra parts are ignored.
@@ -102,7 +102,7 @@ Public Class FormPlotOption
         Textxmarker.Refresh()
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub ButtonPickUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonPickUp.Click
         Dim xmarker As Single
         Xmarker = Textxmarker.Text
         Checkxmarker.CheckState = CheckState.Checked

@@ -80,7 +80,7 @@ Public Class MainWindowTests
                         Dim opt = DirectCast(f, FormOption)
                         Assert.Equal({"30", "600", "10"}, {opt.TextShotTimer.Text, opt.TextPlotTimer.Text, opt.TextMaxAutoShot.Text})
                         opt.TextShotTimer.Text = "5" : opt.TextPlotTimer.Text = "" : opt.TextMaxAutoShot.Text = "1"
-                        opt.Button1.PerformClick()
+                        opt.ButtonSet.PerformClick()
                     End Sub)
         main.CheckAuto.Checked = True
         Assert.Equal(5000, main.TimerShot.Interval)

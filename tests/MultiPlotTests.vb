@@ -76,33 +76,33 @@ Public Class MultiPlotTests
     <Fact>
     Public Sub OptionSetNarrowsTheRangeRefusesAWiderOneAndKeepsTheMarker()
         Dim shown As String = Nothing
-        WithDialogs(Sub() plot.MenuItem4.PerformClick(),
+        WithDialogs(Sub() plot.MenuOption.PerformClick(),
                     Sub(f)
                         Dim o = DirectCast(f, FormPlotOption)
                         o.Textx0.Text = "5" : o.Textx1.Text = "20" : o.Textcharsize.Text = "10"
                         o.Textmargin.Text = "0.1, 0.05, 0.2, 0.05"
                         o.CheckGrid.Checked = False : o.CheckZero.Checked = False
                         o.Checkxmarker.Checked = True : o.Textxmarker.Text = "7"
-                        o.Button1.PerformClick()
+                        o.ButtonSet.PerformClick()
                     End Sub)
         Assert.Equal({5.0F, 20.0F, 5.0F, 20.0F, 10.0F}, {plot.x0init, plot.x1init, plot.x0(1), plot.x1(1), plot.charsize})
         Assert.Equal({0.1F, 0.05F, 0.2F, 0.05F}, {plot.xmargin0, plot.xmargin1, plot.ymargin0, plot.ymargin1})
         Assert.False(plot.flagGrid Or plot.flagZero)
         Assert.Equal(7.0F, Field(Of Single)("xmarker"))
 
-        WithDialogs(Sub() plot.MenuItem4.PerformClick(),
+        WithDialogs(Sub() plot.MenuOption.PerformClick(),
                     Sub(f)
                         Dim o = DirectCast(f, FormPlotOption)
                         shown = o.Textxmarker.Text
                         o.Textx0.Text = "0" : o.Textx1.Text = "25"
-                        o.Button1.PerformClick()
+                        o.ButtonSet.PerformClick()
                     End Sub)
         Assert.Equal("7", shown)
         Assert.Equal({5.0F, 20.0F}, {plot.x0init, plot.x1init})
 
         ' Boxes that are not numbers keep what the window had.
         Dim typed = False
-        Dim texts = WithDialogs(Sub() plot.MenuItem4.PerformClick(),
+        Dim texts = WithDialogs(Sub() plot.MenuOption.PerformClick(),
                                 Sub(f)
                                     If TypeOf f IsNot FormPlotOption Then
                                         f.Close()
@@ -110,7 +110,7 @@ Public Class MultiPlotTests
                                         typed = True
                                         Dim o = DirectCast(f, FormPlotOption)
                                         o.Textx0.Text = "" : o.Textcharsize.Text = "big" : o.Textmargin.Text = "a, b, c, d"
-                                        o.BeginInvoke(New Action(AddressOf o.Button1.PerformClick))
+                                        o.BeginInvoke(New Action(AddressOf o.ButtonSet.PerformClick))
                                     End If
                                 End Sub)
         Assert.Contains("Error in margin ", texts)
@@ -121,12 +121,12 @@ Public Class MultiPlotTests
     <Fact>
     Public Sub PickUpListsTheSampleAtTheMarker()
         Dim rows As New List(Of String)
-        WithDialogs(Sub() plot.MenuItem4.PerformClick(),
+        WithDialogs(Sub() plot.MenuOption.PerformClick(),
                     Sub(f)
                         Dim o = DirectCast(f, FormPlotOption)
                         For Each t In {"5", "25"}
                             o.Textxmarker.Text = t
-                            o.Button2.PerformClick()
+                            o.ButtonPickUp.PerformClick()
                             rows.Add(o.TextData.Text.Split({vbCrLf}, StringSplitOptions.None)(1))
                         Next
                         o.ButtonCancel.PerformClick()
@@ -172,11 +172,11 @@ Public Class MultiPlotTests
 
     <Fact>
     Public Sub ZoomStepsBackOnDoubleClickAndRResetsThePanel()
-        plot.MenuItem6.PerformClick()
-        Assert.Equal("Zoom is On", plot.MenuItem6.Text)
+        plot.MenuZoom.PerformClick()
+        Assert.Equal("Zoom is On", plot.MenuZoom.Text)
         Dim mouse As New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)
         PointAt(0, 5.5, 0.5)
-        Raise(plot, "FormMPlot_MouseDown1", mouse)
+        Raise(plot, "FormMPlot_MouseDown", mouse)
         PointAt(0, 9.5, 0.9)
         Raise(plot, "FormMPlot_MouseUp", mouse)
         Assert.Equal({5.0F, 10.0F}, {plot.x0(0), plot.x1(0)})
@@ -187,7 +187,7 @@ Public Class MultiPlotTests
         Assert.Equal({0.0F, 25.0F}, {plot.x0(0), plot.x1(0)})
 
         PointAt(0, 5.5, 0.5)
-        Raise(plot, "FormMPlot_MouseDown1", mouse)
+        Raise(plot, "FormMPlot_MouseDown", mouse)
         PointAt(0, 9.5, 0.9)
         Raise(plot, "FormMPlot_MouseUp", mouse)
         Raise(plot, "FormMPlot_KeyDown", New KeyEventArgs(Keys.R))
@@ -198,7 +198,7 @@ Public Class MultiPlotTests
         ' moves left so that the margin is on the screen.
         plot.Left = -400
         PointAt(0, 25.3, 0.5)
-        Raise(plot, "FormMPlot_MouseDown1", mouse)
+        Raise(plot, "FormMPlot_MouseDown", mouse)
         PointAt(0, 26, 0.9)
         Raise(plot, "FormMPlot_MouseUp", mouse)
         Assert.True(plot.x0(0) > plot.Xdata(2500))

@@ -24,7 +24,7 @@ Public Class SinglePlotTests
     <Fact>
     Public Sub CamacSheetButtonReadsTheShippedSheet()
         Dim fft = OpenFFT()
-        Assert.Empty(WithDialogs(Sub() fft.Button1.PerformClick()))
+        Assert.Empty(WithDialogs(Sub() fft.ButtonCamacSheet.PerformClick()))
 
         Dim sheet(100) As MagInfo
         Dim index As Integer = -1
