@@ -73,7 +73,6 @@ Iterate:
     ''' r on it lies within [rmin, rmax].
     ''' </summary>
     Public Function CheckClosed(ByVal rarr() As Single, ByVal zarr() As Single, ByVal psiarr(,) As Single, ByVal rstart As Single, ByVal zstart As Single, ByVal rmin As Single, ByVal rmax As Single) As Boolean
-        Dim itot As Integer
         Dim istop As Integer
         Dim npointsmax As Integer
         npointsmax = 10 * (UBound(rarr) + UBound(zarr))
@@ -616,8 +615,8 @@ Iterate:
     Public Sub fftCalc(ByRef x() As Double, ByRef y() As Double, ByVal N As Integer, ByVal id As Double)
         'Calculates the Fast Fourier Transform of x() and y().
         Dim j As Integer, i As Integer
-        Dim ip As Integer, ih As Integer, itheta As Double, c As Double, s As Double, tempr As Double, _
-        tempi As Double, iu As Integer, ka As Integer, ke As Integer, k0 As Integer, k1 As Integer
+        Dim ih As Integer, itheta As Double, c As Double, s As Double, tempr As Double, _
+        tempi As Double, iu As Integer, ka As Integer, k0 As Integer, k1 As Integer
 
         ' N/2 is floating division assigned to an Integer, which is exact for powers of two.
         ih = N / 2 : itheta = 6.283185307 / N

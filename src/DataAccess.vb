@@ -1672,7 +1672,7 @@ Module DataAccess
 
         Dim m As Double, b As Double, b0 As Double                 ' coeficient for power calibrate
         Dim itemp As Integer
-        Dim a As Double, x As Double
+        Dim x As Double
 
         If Mid(CSCtext, 4, 6) = "INFWD" Then
             'V-->W conversion

@@ -5,7 +5,7 @@ Module Eplot
     Public Sub Profile1(ByVal xarr() As Single, ByVal zarr(,) As Single, ByVal title As String)
         ' Cuts the radial profile at the mid-plane axial index of zarr and plots it against xarr.
         ' The curve has UBound(zarr,1)+1 values, paired point by point with xarr.
-        Dim i As Integer, k As Integer
+        Dim i As Integer
         Dim i1 = UBound(zarr, 1) 'radial zone
         Dim k1 = UBound(zarr, 2) 'axial   zone
         ' An empty radial dimension gives i1 = -1, which makes yarr empty and skips the loop.
@@ -23,7 +23,7 @@ Module Eplot
     ''' passed yarr becomes the horizontal axis. It is paired with UBound(zarr,2)+1 values.
     ''' </summary>
     Public Sub Profile1t(ByVal yarr() As Single, ByVal zarr(,) As Single, ByVal title As String)
-        Dim i As Integer, k As Integer
+        Dim i As Integer
         Dim i1 = UBound(zarr, 1) 'radial zone
         Dim k1 = UBound(zarr, 2) 'axial   zone
         Dim xarr(k1) As Single
@@ -39,7 +39,7 @@ Module Eplot
     ''' both dimensions.
     ''' </summary>
     Public Sub Profile2(ByVal xarr() As Single, ByVal zarr(,) As Single, ByVal Zarr2(,) As Single, ByVal title As String)
-        Dim i As Integer, k As Integer
+        Dim i As Integer
         Dim i1 = UBound(zarr, 1) 'radial zone
         Dim k1 = UBound(zarr, 2) 'axial   zone
         Dim yarr(i1) As Single, yarr2(i1) As Single
@@ -54,7 +54,7 @@ Module Eplot
     ''' coordinate array. This lets the two grids differ in size.
     ''' </summary>
     Public Sub Profile2X(ByVal xarr() As Single, ByVal zarr(,) As Single, ByVal xarr2() As Single, ByVal Zarr2(,) As Single, ByVal title As String)
-        Dim i As Integer, k As Integer
+        Dim i As Integer
         Dim i1 = UBound(zarr, 1) 'radial zone
         Dim i2 = UBound(Zarr2, 1) 'radial zone ion
         Dim k1 = UBound(zarr, 2) 'axial   zone
@@ -69,7 +69,7 @@ Module Eplot
         Eplot2X(xarr, yarr, xarr2, yarr2, title)
     End Sub
     Public Sub Profile2t(ByVal yarr() As Single, ByVal zarr(,) As Single, ByVal Zarr2(,) As Single, ByVal title As String)
-        Dim i As Integer, k As Integer
+        Dim i As Integer
         Dim i1 = UBound(zarr, 1) 'radial zone
         Dim k1 = UBound(zarr, 2) 'axial   zone
         Dim xarr(k1) As Single, xarr2(k1) As Single
@@ -84,7 +84,7 @@ Module Eplot
     ''' Indices come from psiext, so psijphi and psi must be at least as large.
     ''' </summary>
     Public Sub Profile(ByVal xarr() As Single, ByVal psiext(,) As Single, ByVal psijphi(,) As Single, ByVal psi(,) As Single, ByVal title As String)
-        Dim i As Integer, k As Integer
+        Dim i As Integer
         Dim i1 = UBound(psiext, 1) 'radial zone
         Dim k1 = UBound(psiext, 2) 'axial   zone
         Dim psiextarr(i1) As Single, psijphiarr(i1) As Single, psitotarr(i1) As Single, psiarr(i1) As Single

@@ -24,7 +24,7 @@ Public Class FormFFT
         Dim f(200), ffx(200), ffy(200), ppx(200), ppy(200), ftresp(200) As Single
         Dim thet, pabs As Single
         Dim i, j, k, cov2(10), ipr, im1, n, l, ip1, nn As Int32
-        Dim twopi, ffxrep As Single
+        Dim ffxrep As Single
         Dim ffrep As Single
         Dim p(2000) As Single
         cov2(1) = 120
@@ -43,7 +43,6 @@ Public Class FormFFT
             n = cov2(j)
             k = n Mod 2
             ffrep = n
-            twopi = ffrep + ffrep
             ip1 = n + 1
             im1 = n - 1
             ' Fills n+1 samples at indices 1 to n+1 (121 for n = 120), so n must stay below 200.

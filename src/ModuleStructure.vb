@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On 
 Imports System.Math
 Module ModuleStructure
-    Private Const conPi As Double = 3.14159265358979
     ''' <summary>
     ''' Structures are value types, so assigning one copies its scalar fields, but array fields such
     ''' as ShotArr and Xdata still refer to the same arrays as the source.
