@@ -1028,7 +1028,7 @@ Iterate:
         End If
 
         'mu0/pi with mu0 = 1.2566*10^-6.
-        ccflux = 3.9998820297855177E-07 / k * Math.Sqrt(r_m * r_c)
+        ccflux = 1.2566E-06 / conPi / k * Math.Sqrt(r_m * r_c)
 
         p = 1.0# - (k ^ 2)
 

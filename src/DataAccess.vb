@@ -586,7 +586,7 @@ Module DataAccess
             ' offset 2048, voltperbit 0.00244140625 and gain 1: bytes 12 and 0 give 3072 - 2048 =
             ' 1024 counts, which is 2.5. The gain divides, so a gain of zero gives infinite or NaN
             ' values.
-            ADCC.data(CInt(itemp / 2)) = ((CInt(temparray(itemp)) * 256 + temparray(itemp + 1) - ADCC.offset) / a) * ADCC.voltperbit
+            ADCC.data(itemp \ 2) = ((CInt(temparray(itemp)) * 256 + temparray(itemp + 1) - ADCC.offset) / a) * ADCC.voltperbit
         Next
         '	smoothing
         Dim points_smoothingwidth As Integer
@@ -1194,7 +1194,7 @@ Module DataAccess
         Dim ampF() As Single = {4.75, 5.08, 5.08, 5.16}
         Dim ampR() As Single = {5, 5, 5.33, 5.33}
 
-        igrill = CInt(CSng(Mid(CSCtext, 4, 1)) - 1)
+        igrill = CInt(Mid(CSCtext, 4, 1)) - 1
         If Mid(CSCtext, 8, 3).ToUpper() = "POW" Then
             If Mid(CSCtext, 5, 3).ToUpper() = "FWD" Then
                 offset = offsetF(igrill)
@@ -1289,7 +1289,7 @@ Module DataAccess
 
         ' The digit at position 4 picks grill 1 to 4 as index 0 to 3. Positions 5 to 7 give FWD or
         ' REF, and positions 8 to 10 give POW or PHA.
-        igrill = CInt(CSng(Mid(CSCtext, 4, 1)) - 1)
+        igrill = CInt(Mid(CSCtext, 4, 1)) - 1
         If Mid(CSCtext, 8, 3).ToUpper() = "POW" Then
             If Mid(CSCtext, 5, 3).ToUpper() = "FWD" Then
                 offset = offsetF(igrill)

@@ -47,7 +47,7 @@ Public Class FormFFT
             im1 = n - 1
             ' Fills n+1 samples at indices 1 to n+1 (121 for n = 120), so n must stay below 200.
             For i = 1 To ip1
-                ppx(i) = CType(i, Single)
+                ppx(i) = i
                 ppy(i) = CType(Math.Sin(i * pabs), Single)
                 ffx(i) = ppy(i)
                 ftresp(i) = ppy(i)

@@ -104,7 +104,7 @@ Public Class FormPlotOption
 
     Private Sub ButtonPickUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonPickUp.Click
         Dim xmarker As Single
-        Xmarker = Textxmarker.Text
+        xmarker = Textxmarker.Text
         Checkxmarker.CheckState = CheckState.Checked
         Dim denom As Double
         Dim ip, is1, kx1, kx0 As Integer
@@ -116,7 +116,7 @@ Public Class FormPlotOption
         ' with Xdata from 0 to 25 and kx1 = 250, the step is 0.1, and a marker at 5 gives (5 - 0)
         ' / 0.1 = 50, the sample TimeSlice picks. Assigning to Integer rounds to nearest, with ties
         ' going to even.
-        kx0 = (Xmarker - Xdata(0)) / denom
+        kx0 = (xmarker - Xdata(0)) / denom
         value = "Shot,  Time[ms], "
         ' Only plots with FlagPlot set get a header, matching the row loop below so the columns
         ' line up.
